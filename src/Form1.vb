@@ -181,7 +181,8 @@ Public Class Form1
             Dim count As Integer
             Dim buffer As Byte()
 
-            lbOpis.Text = "Preuzimanje nadogradnje ..."
+            ' Every change of the form is handed to the form's own thread.
+            Me.Invoke(New MethodInvoker(Sub() lbOpis.Text = "Preuzimanje nadogradnje ..."))
 
             Dim request As WebRequest = WebRequest.Create(New Uri("http://www.invoice-updates.example/Instalacije/FaktureUpdate.exe"))
             request.Timeout = 10000
@@ -190,78 +191,85 @@ Public Class Form1
             strstreams = response.GetResponseStream()
             streamlocal = New FileStream(strPath & "\FaktureUpdate.exe", FileMode.Create)
 
-            progres.Maximum = 27000
-            progres.Value = 0
+            Me.Invoke(New MethodInvoker(Sub()
+                progres.Maximum = 27000
+                progres.Value = 0
+            End Sub))
 
             buffer = New Byte(256) {}
             count = strstreams.Read(buffer, 0, buffer.Length)
-            progres.Value += 1
+            Me.Invoke(New MethodInvoker(Sub() progres.Value += 1))
 
             While count > 0
                 streamlocal.Write(buffer, 0, count)
                 count = strstreams.Read(buffer, 0, buffer.Length)
-                If progres.Maximum > progres.Value + 1 Then
-                    progres.Value += 1
-                    lbDoci.Text = Format(IzracunPosto(), "##0.00") & " %"
-                End If
+                Me.Invoke(New MethodInvoker(Sub()
+                    If progres.Maximum > progres.Value + 1 Then
+                        progres.Value += 1
+                        lbDoci.Text = Format(IzracunPosto(), "##0.00") & " %"
+                    End If
+                End Sub))
             End While
 
             streamlocal.Close()
             strstreams.Close()
             response.Close()
 
-            Application.DoEvents()
+            Me.Invoke(New MethodInvoker(Sub()
+                Application.DoEvents()
 
-            Dim blnRun As Boolean = True
-            Dim blnPoruka As Boolean = False
+                Dim blnRun As Boolean = True
+                Dim blnPoruka As Boolean = False
 
-            For Each p As Process In Process.GetProcesses()
-                If p.ProcessName.Contains("Fakturiranje") Then
-                    If blnPoruka = False Then
-                        lbOpis.Text = "Za nastavak nadogradnje potrebno je da ugasite program drabeRauriranje !!!"
-                        MsgBox("Za nastavak nadogradnje potrebno je da ugasite program drabeRauriranje !!!")
-                        blnPoruka = True
+                For Each p As Process In Process.GetProcesses()
+                    If p.ProcessName.Contains("Fakturiranje") Then
+                        If blnPoruka = False Then
+                            lbOpis.Text = "Za nastavak nadogradnje potrebno je da ugasite program drabeRauriranje !!!"
+                            MsgBox("Za nastavak nadogradnje potrebno je da ugasite program drabeRauriranje !!!")
+                            blnPoruka = True
+                        End If
+                        blnRun = False
+                        Exit For
                     End If
-                    blnRun = False
+                Next
+
+                If blnRun = True Then
+
+                    lbOpis.Text = "Instaliram nadogradnju ..."
+                    progres.Value = 0
+                    progres.Maximum = 2
+
+                    Dim pro As New Process
+
+                    With pro
+                        .StartInfo.FileName = strPath & "\FaktureUpdate.exe"
+                        .StartInfo.Arguments = "/VERYSILENT"
+                        .Start()
+                    End With
+
+                    progres.Value += 1
+
+                    While Not pro.HasExited
+                        Application.DoEvents()
+                    End While
+
+                    progres.Value += 1
+
+                    MessageBox.Show("Nadogradnja je uspješno završena.", "Nadogradnja", MessageBoxButtons.OK, MessageBoxIcon.Information)
+
+                    pro = New Process
+                    With pro
+                        .StartInfo.FileName = strPath & "\Fakturiranje.exe"
+                        .Start()
+                    End With
+
+                    Me.Close()
+
+                Else
+                    btnprovjeri.Text = "Nastavi nadogradnju"
+                    btnprovjeri.Enabled = True
                 End If
-            Next
-
-            If blnRun = True Then
-
-                lbOpis.Text = "Instaliram nadogradnju ..."
-                progres.Value = 0
-                progres.Maximum = 2
-
-                Dim pro As New Process
-
-                With pro
-                    .StartInfo.FileName = strPath & "\FaktureUpdate.exe"
-                    .StartInfo.Arguments = "/VERYSILENT"
-                    .Start()
-                End With
-
-                progres.Value += 1
-
-                While Not pro.HasExited
-                    Application.DoEvents()
-                End While
-
-                progres.Value += 1
-
-                MessageBox.Show("Nadogradnja je uspješno završena.", "Nadogradnja", MessageBoxButtons.OK, MessageBoxIcon.Information)
-
-                pro = New Process
-                With pro
-                    .StartInfo.FileName = strPath & "\Fakturiranje.exe"
-                    .Start()
-                End With
-
-                Me.Close()
-
-            Else
-                btnprovjeri.Text = "Nastavi nadogradnju"
-                btnprovjeri.Enabled = True
-            End If
+            End Sub))
 
 
         Catch ex As Exception
