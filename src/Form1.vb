@@ -22,7 +22,7 @@ Public Class Form1
 
             strstreams = (request.GetResponse().GetResponseStream())
             Dim sr As StreamReader = New StreamReader(strstreams)
-            Dim intBackVersion As Integer
+            Dim intBackVersion As Version
             Dim strLastVersion As String
 
             strLastVersion = sr.ReadLine()
@@ -33,11 +33,11 @@ Public Class Form1
 
             progres.Value += 1
 
-            Dim intLastVersion As Integer = CInt(strLastVersion.Replace(".", String.Empty))
+            Dim intLastVersion As Version = New Version(strLastVersion)
 
             strVerzijaStara = My.Application.Info.Version.ToString
 
-            intBackVersion = CInt(strVerzijaStara.Replace(".", String.Empty))
+            intBackVersion = New Version(strVerzijaStara)
 
             If intLastVersion > intBackVersion Then
                 MsgBox("Nadogradnja za aplikaciju je pronađena na poslužitelju", MsgBoxStyle.Information)
@@ -174,10 +174,10 @@ Public Class Form1
     End Sub
 
     Private Sub BackgroundWorker1_DoWork(sender As Object, e As System.ComponentModel.DoWorkEventArgs) Handles BackgroundWorker1.DoWork
+        Dim response As WebResponse = Nothing
+        Dim strstreams As Stream = Nothing
+        Dim streamlocal As FileStream = Nothing
         Try
-            Dim response As WebResponse = Nothing
-            Dim strstreams As Stream = Nothing
-            Dim streamlocal As FileStream = Nothing
             Dim count As Integer
             Dim buffer As Byte()
 
@@ -273,6 +273,16 @@ Public Class Form1
 
 
         Catch ex As Exception
+            Me.Invoke(New MethodInvoker(Sub()
+                progres.Value = 0
+                lbOpis.Text = String.Empty
+                MsgBox(ex.Message)
+                btnprovjeri.Enabled = True
+            End Sub))
+        Finally
+            If streamlocal IsNot Nothing Then streamlocal.Close()
+            If strstreams IsNot Nothing Then strstreams.Close()
+            If response IsNot Nothing Then response.Close()
         End Try
     End Sub
 End Class

@@ -97,6 +97,7 @@ Public Class Form1Tests
     <Theory>
     <InlineData("1.0.0.1", "Instaliraj nadogradnju", "Nadogradnja za aplikaciju je pronađena na poslužitelju")>
     <InlineData("1.0.0.0", "Provjeri nadogradnju", "Nadogradnja za aplikaciju nije pronađena na poslužitelju")>
+    <InlineData("1.1", "Instaliraj nadogradnju", "Nadogradnja za aplikaciju je pronađena na poslužitelju")>
     <InlineData(Nothing, "Provjeri nadogradnju", "(404) Not Found")>
     Public Sub CheckComparesTheServersVersionWithTheProgramsOwn(version As String, caption As String, message As String)
         If version Is Nothing Then File.Delete(Path.Combine(Served, "Verzija.txt")) Else File.WriteAllText(Path.Combine(Served, "Verzija.txt"), version)
@@ -104,7 +105,7 @@ Public Class Form1Tests
         Dim button As Button = Click(form, "btnprovjeri")
         Assert.Contains(message, messages.Single())
         Assert.Equal(caption, button.Text)
-        Assert.Equal(version = "1.0.0.1", button.Enabled)
+        Assert.Equal(caption = "Instaliraj nadogradnju", button.Enabled)
         form.Close()
     End Sub
 
@@ -116,6 +117,18 @@ Public Class Form1Tests
         WaitFor(Function() form.IsDisposed AndAlso Ran().Length = 2)
         Assert.Equal(File.ReadAllBytes(Path.Combine(Served, "FaktureUpdate.exe")), File.ReadAllBytes(Path.Combine(Install, "FaktureUpdate.exe")))
         Assert.Equal({"FaktureUpdate.exe /VERYSILENT", "Fakturiranje.exe"}, Ran())
+    End Sub
+
+    <Fact>
+    Public Sub InstallReportsAFailedDownloadAndCanBeTriedAgain()
+        File.Delete(Path.Combine(Served, "FaktureUpdate.exe"))
+        Dim form As Updater.Form1 = Shown()
+        Click(form, "btnprovjeri")
+        Dim button As Button = Click(form, "btnprovjeri")
+        WaitFor(Function() button.Enabled)
+        Assert.Contains("(404) Not Found", messages.Last())
+        Assert.Empty(Ran())
+        form.Close()
     End Sub
 
     <Fact>
