@@ -61,7 +61,7 @@ Public Class Form1
 
     End Function
 
-    Private Sub Button1_Click(sender As Object, e As EventArgs) Handles btnprovjeri.Click
+    Private Sub btnprovjeri_Click(sender As Object, e As EventArgs) Handles btnprovjeri.Click
 
         Select Case btnprovjeri.Text
 
