@@ -22,7 +22,7 @@ Public Class Form1
 
             strstreams = (request.GetResponse().GetResponseStream())
             Dim sr As StreamReader = New StreamReader(strstreams)
-            Dim intBackVersion As Version
+            Dim verCurrentVersion As Version
             Dim strLastVersion As String
 
             strLastVersion = sr.ReadLine()
@@ -33,13 +33,13 @@ Public Class Form1
 
             progres.Value += 1
 
-            Dim intLastVersion As Version = New Version(strLastVersion)
+            Dim verLastVersion As Version = New Version(strLastVersion)
 
             strVerzijaStara = My.Application.Info.Version.ToString
 
-            intBackVersion = New Version(strVerzijaStara)
+            verCurrentVersion = New Version(strVerzijaStara)
 
-            If intLastVersion > intBackVersion Then
+            If verLastVersion > verCurrentVersion Then
                 MsgBox("Nadogradnja za aplikaciju je pronađena na poslužitelju", MsgBoxStyle.Information)
                 btnprovjeri.Text = "Instaliraj nadogradnju"
                 LinkLabel1.Visible = True
