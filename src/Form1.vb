@@ -11,7 +11,7 @@ Public Class Form1
     Private Function PROVIJERA() As Boolean
 
         Try
-            Dim strstreams As System.IO.Stream = Nothing
+            Dim responseStream As System.IO.Stream = Nothing
             btnprovjeri.Enabled = False
             lbOpis.Text = "Kontaktiram poslužitelj ..."
             progres.Value = 0
@@ -20,8 +20,8 @@ Public Class Form1
             Dim request As WebRequest = WebRequest.Create(New Uri("http://www.invoice-updates.example/Instalacije/Verzija.txt"))
             request.Timeout = 30000
 
-            strstreams = (request.GetResponse().GetResponseStream())
-            Dim sr As StreamReader = New StreamReader(strstreams)
+            responseStream = (request.GetResponse().GetResponseStream())
+            Dim sr As StreamReader = New StreamReader(responseStream)
             Dim verCurrentVersion As Version
             Dim strLastVersion As String
 
@@ -175,7 +175,7 @@ Public Class Form1
 
     Private Sub BackgroundWorker1_DoWork(sender As Object, e As System.ComponentModel.DoWorkEventArgs) Handles BackgroundWorker1.DoWork
         Dim response As WebResponse = Nothing
-        Dim strstreams As Stream = Nothing
+        Dim responseStream As Stream = Nothing
         Dim streamlocal As FileStream = Nothing
         Try
             Dim count As Integer
@@ -188,7 +188,7 @@ Public Class Form1
             request.Timeout = 10000
 
             response = request.GetResponse()
-            strstreams = response.GetResponseStream()
+            responseStream = response.GetResponseStream()
             streamlocal = New FileStream(strPath & "\FaktureUpdate.exe", FileMode.Create)
 
             Me.Invoke(New MethodInvoker(Sub()
@@ -197,12 +197,12 @@ Public Class Form1
             End Sub))
 
             buffer = New Byte(256) {}
-            count = strstreams.Read(buffer, 0, buffer.Length)
+            count = responseStream.Read(buffer, 0, buffer.Length)
             Me.Invoke(New MethodInvoker(Sub() progres.Value += 1))
 
             While count > 0
                 streamlocal.Write(buffer, 0, count)
-                count = strstreams.Read(buffer, 0, buffer.Length)
+                count = responseStream.Read(buffer, 0, buffer.Length)
                 Me.Invoke(New MethodInvoker(Sub()
                     If progres.Maximum > progres.Value + 1 Then
                         progres.Value += 1
@@ -212,7 +212,7 @@ Public Class Form1
             End While
 
             streamlocal.Close()
-            strstreams.Close()
+            responseStream.Close()
             response.Close()
 
             Me.Invoke(New MethodInvoker(Sub()
@@ -281,7 +281,7 @@ Public Class Form1
             End Sub))
         Finally
             If streamlocal IsNot Nothing Then streamlocal.Close()
-            If strstreams IsNot Nothing Then strstreams.Close()
+            If responseStream IsNot Nothing Then responseStream.Close()
             If response IsNot Nothing Then response.Close()
         End Try
     End Sub
