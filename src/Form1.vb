@@ -20,7 +20,7 @@ Public Class Form1
             Dim request As WebRequest = WebRequest.Create(New Uri("http://www.invoice-updates.example/Instalacije/Verzija.txt"))
             request.Timeout = 30000
 
-            responseStream = (request.GetResponse().GetResponseStream())
+            responseStream = request.GetResponse().GetResponseStream()
             Dim sr As StreamReader = New StreamReader(responseStream)
             Dim verCurrentVersion As Version
             Dim strLastVersion As String
@@ -152,7 +152,7 @@ Public Class Form1
 
             Else
                 Dim strCurentPath As String = IO.Path.GetDirectoryName(System.Reflection.Assembly.GetExecutingAssembly().GetName().CodeBase)
-                Dim indx As Integer = strCurentPath.IndexOf(":".ToCharArray())
+                Dim indx As Integer = strCurentPath.IndexOf(":")
                 strPath = strCurentPath.Substring(indx + 2)
             End If
 
@@ -162,7 +162,7 @@ Public Class Form1
 
     Private Sub Form1_Shown(sender As Object, e As EventArgs) Handles Me.Shown
         If My.Application.CommandLineArgs.Count = 1 Then
-            Dim strParam As String = My.Application.CommandLineArgs(0).ToString
+            Dim strParam As String = My.Application.CommandLineArgs(0)
             Select Case strParam
                 Case "0"
                 Case "1"
